@@ -1,0 +1,237 @@
+''' <summary>
+''' Shows DBNull and new-row cells as italic NULL, moves across cells with Tab and Shift+Tab, sets
+''' DBNull with Ctrl+0 and restores a row with Escape.
+''' </summary>
+Public Class DataGridViewEx
+    Inherits DataGridView
+
+    Private _DataRow As DataGridViewRow '入力前のデータを保持
+    Private _GridTextBox As DataGridViewTextBoxEditingControl = Nothing
+
+    ''' <summary>
+    ''' 入力エリアにフォーカスされたタイミングの入力行データ
+    ''' </summary>
+    Public ReadOnly Property BeforeEditRow() As DataGridViewRow
+        Get
+            Return _DataRow
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' DBNULL表示用のイベント(継承時はOverrideする)
+    ''' </summary>
+    Protected Overrides Sub OnCellFormatting(ByVal e As DataGridViewCellFormattingEventArgs)
+
+        MyBase.OnCellFormatting(e)
+        ' A value already formatted by the base class or a handler is left alone.
+        If e.FormattingApplied Then Exit Sub
+
+        If e.Value Is DBNull.Value Then
+            e.CellStyle.Font = New Font(e.CellStyle.Font, FontStyle.Italic)
+            e.Value = "NULL"
+            e.FormattingApplied = True
+        ElseIf Rows(e.RowIndex).IsNewRow Then
+            e.CellStyle.Font = New Font(e.CellStyle.Font, FontStyle.Italic)
+            e.Value = "NULL"
+            e.FormattingApplied = True
+        End If
+
+    End Sub
+
+    Protected Overrides Sub OnEditingControlShowing(ByVal e As DataGridViewEditingControlShowingEventArgs)
+
+        If TypeOf e.Control Is DataGridViewTextBoxEditingControl Then
+
+            _GridTextBox = DirectCast(e.Control, DataGridViewTextBoxEditingControl)
+            ' Removed in OnCellEndEdit, so each edit session adds exactly one handler.
+            AddHandler _GridTextBox.TextChanged, AddressOf DataGridViewTextBox_TextChanged
+
+        End If
+
+        MyBase.OnEditingControlShowing(e)
+
+    End Sub
+
+    Protected Overrides Sub OnCellEndEdit(ByVal e As DataGridViewCellEventArgs)
+
+        If _GridTextBox IsNot Nothing Then
+            RemoveHandler _GridTextBox.TextChanged, AddressOf DataGridViewTextBox_TextChanged
+            ' An emptied text box stores "" in the cell.
+            If _GridTextBox.Text = "" Then
+                Me.CurrentCell.Value = ""
+            End If
+            _GridTextBox = Nothing
+        End If
+
+
+        MyBase.OnCellEndEdit(e)
+
+    End Sub
+
+    ''' <summary>
+    ''' テキストボックス内にデータがある場合、通常の文字で表示する.
+    ''' </summary>
+    Private Sub DataGridViewTextBox_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.TextChanged
+
+        ' Once there is non-blank text, the italic NULL style gives way to the regular font.
+        If _GridTextBox.Text.Trim() <> "" Then
+            _GridTextBox.Font = New Font(DefaultCellStyle.Font, FontStyle.Regular)
+        End If
+
+    End Sub
+
+    ''' <summary>
+    ''' カスタムキーアサイン
+    ''' </summary>
+    Protected Overrides Function ProcessDialogKey(ByVal keyData As Keys) As Boolean
+
+        Select Case keyData
+            ' Back Or LButton has the same value as Tab, so this case is Shift+Tab.
+            Case (Keys.Shift Or Keys.LButton Or Keys.Back)
+
+                With Me
+                    ' Only with a single cell selected and no whole rows; otherwise default
+                    ' handling applies.
+                    If .SelectedRows.Count = 0 Then
+                        If .SelectedCells.Count = 1 Then
+                            Dim Pos As Point = .CurrentCellAddress
+
+                            ' From column 0 it goes to the last column of the previous row, and
+                            ' from the first row it wraps to the last row.
+                            If Pos.X - 1 < 0 Then
+                                Pos.X = .ColumnCount - 1
+                                If Pos.Y - 1 < 0 Then
+                                    Pos.Y = .Rows.Count - 1
+                                Else
+                                    Pos.Y = Pos.Y - 1
+                                End If
+                            Else
+                                Pos.X = Pos.X - 1
+                            End If
+
+                            ' A refused move is swallowed; BeginEdit then applies to whichever
+                            ' cell stayed current.
+                            Try
+                                .CurrentCell = .Rows(Pos.Y).Cells(Pos.X)
+                            Catch ex As Exception
+                            End Try
+
+                            .BeginEdit(True)
+
+                        Else
+                            Return MyBase.ProcessDialogKey(keyData)
+                        End If
+                    Else
+                        Return MyBase.ProcessDialogKey(keyData)
+                    End If
+                End With
+
+            Case Keys.Tab
+
+                With Me
+                    If .SelectedRows.Count = 0 Then
+                        If .SelectedCells.Count = 1 Then
+                            Dim Pos As Point = .CurrentCellAddress
+
+                            If Pos.X + 1 <= .ColumnCount - 1 Then
+                                Pos.X = Pos.X + 1
+                            Else
+                                Pos.X = 0
+                                If Pos.Y + 1 <= .Rows.Count - 1 Then
+                                    Pos.Y = Pos.Y + 1
+                                Else
+                                    Pos.Y = 0
+                                End If
+                            End If
+
+                            Try
+                                .CurrentCell = .Rows(Pos.Y).Cells(Pos.X)
+                            Catch ex As Exception
+                            End Try
+
+                            .BeginEdit(True)
+                        Else
+                            Return MyBase.ProcessDialogKey(keyData)
+                        End If
+                    Else
+                        Return MyBase.ProcessDialogKey(keyData)
+                    End If
+                End With
+
+            ' ShiftKey Or Space equals D0, so both cases are Ctrl+0, on the top row or the keypad.
+            Case (Keys.ShiftKey Or Keys.Space Or Keys.Control), (Keys.NumPad0 Or Keys.Control)
+
+                ' The edit is committed first so the editing control does not write its text over
+                ' the new value.
+                EndEdit()
+                CurrentCell.Value = DBNull.Value
+                ' If the cell did not keep DBNull, Nothing is stored instead.
+                If CurrentCell.Value IsNot DBNull.Value Then CurrentCell.Value = Nothing
+                BeginEdit(True)
+
+            Case Keys.Escape
+
+                ' Escape acts only on a row with uncommitted changes, and returns True either way,
+                ' so base Escape handling never runs.
+                If IsCurrentRowDirty Then
+
+                    '新規行なら行を削除
+                    If _DataRow.Tag = True Then
+                        Rows.RemoveAt(CurrentRow.Index)
+                    Else
+
+                        ' Cells are restored by index from the snapshot, which assumes the same
+                        ' column count as when the row was entered; error texts are cleared.
+                        For ii As Short = 0 To CurrentRow.Cells.Count - 1
+                            With CurrentRow.Cells(ii)
+                                If _DataRow.Cells(ii).Value Is DBNull.Value Then
+                                    .Value = DBNull.Value
+                                    If .Value IsNot DBNull.Value Then .Value = Nothing
+                                Else
+                                    .Value = _DataRow.Cells(ii).Value
+                                End If
+                                .ErrorText = ""
+                            End With
+                        Next
+                    End If
+                    BeginEdit(True)
+                End If
+
+            Case Else
+
+                Return MyBase.ProcessDialogKey(keyData)
+        End Select
+
+        Return True
+
+    End Function
+
+    ''' <summary>
+    ''' 行に入った時イベント(継承時はOverrideする)
+    ''' 現在の行データをバックアップ
+    ''' </summary>
+    Protected Overrides Sub OnRowEnter(ByVal e As DataGridViewCellEventArgs)
+
+        '入力エリア移動時にロールバックデータを作成
+        If Me.IsCurrentRowDirty = False Then
+
+            ' The snapshot is taken only while the row is not dirty, so re-entering a row under
+            ' edit keeps its pre-edit values.
+            _DataRow = New DataGridViewRow
+            With Rows(e.RowIndex).Cells
+                For ii As Short = 0 To .Count - 1
+                    _DataRow.Cells.Add(DirectCast(.Item(ii).Clone, DataGridViewCell))
+                    _DataRow.Cells(ii).Value = .Item(ii).Value
+                Next
+            End With
+
+            ' Records whether the row was the new-row placeholder; read by Escape.
+            _DataRow.Tag = Rows(e.RowIndex).IsNewRow
+
+        End If
+
+        MyBase.OnRowEnter(e)
+
+    End Sub
+
+End Class
