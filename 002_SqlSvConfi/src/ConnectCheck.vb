@@ -2,7 +2,7 @@ Imports System.ComponentModel
 Imports System.Data.SqlClient
 
 ''' <summary>
-''' Hidden panel that tests connections in the background; each call to f adds a checker whose
+''' Hidden panel that tests connections in the background; each call to CheckStart adds a checker whose
 ''' result is raised again as CheckedEnd.
 ''' </summary>
 Public Class ConnectCheck
@@ -15,7 +15,7 @@ Public Class ConnectCheck
         Me.Visible = False
     End Sub
 
-    Public Sub f(ByVal SqlCn As SqlConnect)
+    Public Sub CheckStart(ByVal SqlCn As SqlConnect)
 
         ' Grows by one per call; every checker is kept until Dispose.
         ReDim Preserve _ChkObj(_ChkObj.Length)
@@ -27,7 +27,7 @@ Public Class ConnectCheck
 
     Public Sub Cancel()
 
-        ' Requires f to have been called at least once; only the latest check is cancelled,
+        ' Requires CheckStart to have been called at least once; only the latest check is cancelled,
         ' earlier ones still report.
         _ChkObj(_ChkObj.Length - 1).CheckCancel()
 

@@ -1,6 +1,4 @@
 Imports SqlSvConfi.SqlSvConfi_Module
-Imports SqlSvConfi.SqlSvConfi_Module.SQL
-Imports SqlSvConfi.SqlSvConfi_Module.SysClass
 Imports System.Data.SqlClient
 Imports System.Globalization
 
@@ -557,7 +555,7 @@ Public Class frmTableContents
 
             Try
                 _SqlCn.ChangeCatalog(_CatalogName)
-                _ColumnData = _SqlCn.OpenDataSource(GetColumnDataSQL(_SqlCn, _TableName), _TableName)
+                _ColumnData = _SqlCn.OpenDataSource(SysClass.GetColumnDataSQL(_SqlCn, _TableName), _TableName)
                 With _ColumnData.Tables(_TableName)
                     Dim Loop1 As Int32
 
@@ -566,7 +564,7 @@ Public Class frmTableContents
                         ' Fills DataType from the raw type columns. CInt and CShort throw if
                         ' Length, Int, Dec or Digit come back empty or DBNull, and the general
                         ' Catch below handles that.
-                        .Rows(Loop1).Item("DataType") = GetDataType(.Rows(Loop1).Item("TypeName").ToString, CInt(.Rows(Loop1).Item("Length").ToString), CShort(.Rows(Loop1).Item("Int").ToString), CShort(.Rows(Loop1).Item("Dec").ToString), CShort(.Rows(Loop1).Item("Digit").ToString), .Rows(Loop1).Item("UserTypeName").ToString)
+                        .Rows(Loop1).Item("DataType") = SysClass.GetDataType(.Rows(Loop1).Item("TypeName").ToString, CInt(.Rows(Loop1).Item("Length").ToString), CShort(.Rows(Loop1).Item("Int").ToString), CShort(.Rows(Loop1).Item("Dec").ToString), CShort(.Rows(Loop1).Item("Digit").ToString), .Rows(Loop1).Item("UserTypeName").ToString)
                     Next
                 End With
 
@@ -574,12 +572,12 @@ Public Class frmTableContents
                 ' connection string.
                 _SqlCn.Close()
 
-                Sps(" SELECT " & Me.TableName & ".* " & _
+                SQL.Sps(" SELECT " & Me.TableName & ".* " & _
                     "FROM " & Me.TableName)
 
                 ' Points the adapter's connection at the chosen database. This only happens if the
                 ' string contains exactly "Catalog=master"; otherwise it is used unchanged.
-                _DataAdapter = New SqlDataAdapter(GetSql, _SqlCn.ConnectionString.Replace("Catalog=master", "Catalog=" & _CatalogName))
+                _DataAdapter = New SqlDataAdapter(SQL.GetSql, _SqlCn.ConnectionString.Replace("Catalog=master", "Catalog=" & _CatalogName))
 
                 ' The builder attaches itself to the adapter to supply INSERT, UPDATE and DELETE
                 ' commands. Updates and deletes need a primary key or unique column in the table.
@@ -599,7 +597,7 @@ Public Class frmTableContents
             Catch ex As SqlClient.SqlException
                 DataClear()
 
-                ErrorMessageBox(Me, "テーブルの内容を取得できません。", ex)
+                SysClass.ErrorMessageBox(Me, "テーブルの内容を取得できません。", ex)
             Catch ex As System.Exception
                 DataClear()
 
