@@ -45,7 +45,6 @@ Partial Class frmLogin
         '
         'btnConnect
         '
-        Me.btnConnect.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.btnConnect.Location = New System.Drawing.Point(244, 236)
         Me.btnConnect.Name = "btnConnect"
         Me.btnConnect.Size = New System.Drawing.Size(75, 23)
@@ -55,7 +54,6 @@ Partial Class frmLogin
         '
         'btnCancel
         '
-        Me.btnCancel.DialogResult = System.Windows.Forms.DialogResult.Cancel
         Me.btnCancel.Location = New System.Drawing.Point(324, 236)
         Me.btnCancel.Name = "btnCancel"
         Me.btnCancel.Size = New System.Drawing.Size(75, 23)

@@ -175,19 +175,20 @@ Public Class frmLogin
         prgBar.ProgStart()
         _SqlCn = New SqlConnect(cboDataSource.Text, cboSecurity.SelectedIndex, cboUserID.Text, txtPassword.Text)
         ConnectCheck1.CheckStart(_SqlCn)
-        ' The Connect button carries DialogResult OK, which would close the form at once;
-        ' resetting it keeps the dialog open until the background check reports success.
+        ' The buttons carry no DialogResult (under Mono setting one closes a modal form at once, even
+        ' if reset afterwards): the dialog stays open until the background check reports success.
         Me.DialogResult = Windows.Forms.DialogResult.None
     End Sub
 
     Private Sub btnCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancel.Click
-        ' During a check, Cancel stops it and keeps the dialog open; otherwise the button's Cancel
-        ' result closes the form.
+        ' During a check, Cancel stops it and keeps the dialog open; otherwise it closes the form.
         If Not btnConnect.Enabled Then
             ConnectCheck1.Cancel()
             prgBar.ProgEnd()
             btnConnect.Enabled = True
             Me.DialogResult = Windows.Forms.DialogResult.None
+        Else
+            Me.DialogResult = Windows.Forms.DialogResult.Cancel
         End If
     End Sub
 

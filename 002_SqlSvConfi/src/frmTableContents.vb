@@ -616,6 +616,10 @@ Public Class frmTableContents
         '総数 = 行数
         '編集可能なデータグリッドの場合、
         '行数の総数は「新しい行」分を除かねばならない
-        lblCount.Text = "/" & dgvContensData.Rows.Count - 1
+        If _UseEdit = False Then
+            lblCount.Text = "/" & dgvContensData.Rows.Count
+        Else
+            lblCount.Text = "/" & dgvContensData.Rows.Count - 1
+        End If
     End Sub
 End Class

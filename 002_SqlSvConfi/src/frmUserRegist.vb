@@ -32,7 +32,7 @@ Public Class frmUserRegist
     Private Sub btnOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
 
         If DataCheck() = False Then
-            ' Without this, the OK button's DialogResult would close the dialog.
+            ' Keeps the dialog open so the user can fill in the flagged fields.
             Me.DialogResult = Windows.Forms.DialogResult.None
             Exit Sub
         End If
@@ -58,6 +58,7 @@ Public Class frmUserRegist
                 Exit Sub
             End Try
             MessageBox.Show("登録が完了しました。" & vbNewLine & "弊社ツールをご評価いただき、ありがとうございます。", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Information)
+            Me.DialogResult = Windows.Forms.DialogResult.OK
         Else
             MessageBox.Show("入力されたユーザーID、またはライセンスキーが不正です。", Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
             ' Keeps the dialog open so the user can correct the input.
