@@ -4,7 +4,7 @@ Imports SqlSvConfi.SqlSvConfi_Module
 
 ''' <summary>SqlSvConfi's windows against the SQL Server stand-in, each test on a first start.</summary>
 <Collection("SqlSvConfi")>
-Public Class SqlSvConfiTest
+Partial Public Class SqlSvConfiTest
     Implements IDisposable
 
     Protected ReadOnly Server As SqlServerStandIn

@@ -17,6 +17,44 @@ Public Class DataGridViewEx
         End Get
     End Property
 
+    Private _RowEdited As Boolean = False '現在の行で値が変更されたか
+
+    ''' <summary>
+    ''' 現在の行に未コミットの変更があるか
+    ''' </summary>
+    ''' <remarks>
+    ''' Mono's grid reports only the cell being edited; a value changed in the current row since it
+    ''' was entered counts here too, until another row becomes current.
+    ''' </remarks>
+    Public Shadows ReadOnly Property IsCurrentRowDirty() As Boolean
+        Get
+            Return _RowEdited OrElse MyBase.IsCurrentRowDirty
+        End Get
+    End Property
+
+    Protected Overrides Sub OnCellValueChanged(ByVal e As DataGridViewCellEventArgs)
+        If CurrentCell IsNot Nothing AndAlso e.RowIndex = CurrentCell.RowIndex Then _RowEdited = True
+        MyBase.OnCellValueChanged(e)
+    End Sub
+
+    ''' <summary>
+    ''' 行を移動する前に行の検証(RowValidating)を行う
+    ''' </summary>
+    ''' <remarks>Mono's grid never raises RowValidating; a cancelled validation keeps the row.</remarks>
+    Protected Overrides Function SetCurrentCellAddressCore(ByVal columnIndex As Integer, ByVal rowIndex As Integer, ByVal setAnchorCellAddress As Boolean, ByVal validateCurrentCell As Boolean, ByVal throughMouseClick As Boolean) As Boolean
+        Dim RowChanged As Boolean = CurrentCell Is Nothing OrElse rowIndex <> CurrentCell.RowIndex
+        If CurrentCell IsNot Nothing AndAlso RowChanged Then
+            ' As in .NET, the cell's edit ends before the row is validated.
+            If IsCurrentCellInEditMode AndAlso Not EndEdit() Then Return False
+            Dim e As New DataGridViewCellCancelEventArgs(CurrentCell.ColumnIndex, CurrentCell.RowIndex)
+            OnRowValidating(e)
+            If e.Cancel Then Return False
+        End If
+        If Not MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick) Then Return False
+        If RowChanged Then _RowEdited = False
+        Return True
+    End Function
+
     ''' <summary>
     ''' DBNULL表示用のイベント(継承時はOverrideする)
     ''' </summary>

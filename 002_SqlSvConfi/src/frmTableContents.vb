@@ -401,9 +401,10 @@ Public Class frmTableContents
                             '選択されている行を削除
                             For Each SelectedRow In .SelectedRows
                                 If Not SelectedRow.IsNewRow Then
-                                    ' Removing a bound row marks its DataRow as deleted, and the
-                                    ' Update below turns it into a DELETE.
-                                    dgvContensData.Rows.Remove(SelectedRow)
+                                    ' Removing the row's item from the binding source marks its
+                                    ' DataRow as deleted (Mono's Rows.Remove leaves the data source
+                                    ' as it is), and the Update below turns it into a DELETE.
+                                    _BindingSource.Remove(SelectedRow.DataBoundItem)
                                 End If
                             Next
 
