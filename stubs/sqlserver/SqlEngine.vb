@@ -218,24 +218,18 @@ Public Class DbSession
     Public Function ExecuteBatch(ByVal batch As String, ByVal parameters As Dictionary(Of String, Object), ByVal w As TokenWriter, ByVal inProc As Boolean) As Boolean
         Dim doneToken As Integer = If(inProc, &HFF, &HFD)
         Dim wroteAny As Boolean = False
+        ' SqlClient's browse-mode batch ends its SELECT with "SET FMTONLY OFF" and no semicolon.
+        batch = Regex.Replace(batch, "\s+(SET\s+FMTONLY\s+OFF)", ";$1", RegexOptions.IgnoreCase)
         SyncLock _Engine.Gate
             For Each statement As String In SplitStatements(Regex.Replace(batch, "^\s*--.*$", "", RegexOptions.Multiline))
-                ' SqlClient's browse-mode batch ends its SELECT with "SET FMTONLY OFF" and no semicolon.
-                statement = Regex.Replace(statement, "\s+SET\s+FMTONLY\s+OFF\s*$", "", RegexOptions.IgnoreCase)
                 Dim previousDone As Integer = w.LastDone
                 Try
                     If Execute(statement, parameters, w, doneToken) Then
                         w.MoreFollows(previousDone)
                         wroteAny = True
                     End If
-                Catch ex As SqlError
-                    LastError = ex.Message
-                    w.MoreFollows(previousDone)
-                    w.ErrorToken(ex.Number, 1, ex.Severity, ex.Message)
-                    w.Done(2, 0, 0, doneToken)
-                    Return False
-                Catch ex As SqliteException
-                    Dim e As SqlError = Translate(ex)
+                Catch ex As Exception When TypeOf ex Is SqlError OrElse TypeOf ex Is SqliteException
+                    Dim e As SqlError = If(TypeOf ex Is SqlError, DirectCast(ex, SqlError), Translate(DirectCast(ex, SqliteException)))
                     LastError = e.Message
                     w.MoreFollows(previousDone)
                     w.ErrorToken(e.Number, 1, e.Severity, e.Message)
@@ -243,10 +237,6 @@ Public Class DbSession
                     Return False
                 End Try
             Next
-            If Regex.IsMatch(batch, "SET\s+FMTONLY\s+OFF\s*;?\s*(SET\s+NO_BROWSETABLE\s+OFF\s*;?\s*)?$", RegexOptions.IgnoreCase) Then
-                _FmtOnly = False
-                _Browse = False
-            End If
         End SyncLock
         If Not wroteAny Then w.Done(0, 0, 0, doneToken)
         Return True
