@@ -7,6 +7,7 @@ Partial Public Class SqlSvConfiTest
     Private Function OpenEditWindow() As DataGridViewEx
         Dim main As frmMain = OpenMainWindow()
         Dim contents As frmTableContents = DirectCast(OpenTableWindow(main, "dbo.Customers", main.mnuEdit), frmTableContents)
+        Ui.Messages.Clear()
         Return contents.dgvContensData
     End Function
 
@@ -98,6 +99,61 @@ Partial Public Class SqlSvConfiTest
 
         PressKey(grid, "ProcessDialogKey", Keys.Escape)
         Assert.Equal("ヤマダ タロウ", row.Cells("Kana").Value)
+    End Sub
+
+    <Fact>
+    Public Sub NewRowIsInsertedWhenFilledAndLeft()
+        Dim grid As DataGridViewEx = OpenEditWindow()
+        grid.CurrentCell = grid.Rows(grid.NewRowIndex).Cells("CustomerID")
+        Assert.Empty(Ui.Messages)
+        Dim row As DataGridViewRow = grid.CurrentRow
+        TypeInto(grid, row.Cells("CustomerID"), "60")
+        TypeInto(grid, row.Cells("Name"), "高橋 三郎")
+        grid.CurrentCell = row.Cells("Active")
+        row.Cells("Active").Value = True
+
+        LeaveRow(grid, RowOf(grid, 1).Index)
+        Assert.Empty(Ui.Messages)
+        Assert.Equal("高橋 三郎", ReadValue("SELECT Name FROM dbo.Customers WHERE CustomerID = 60"))
+    End Sub
+
+    <Fact>
+    Public Sub CtrlZeroOnValueIsCommittedAsNull()
+        Dim grid As DataGridViewEx = OpenEditWindow()
+        grid.CurrentCell = RowOf(grid, 1).Cells("Registered")
+        PressKey(grid, "ProcessDialogKey", Keys.Control Or Keys.D0)
+
+        LeaveRow(grid, RowOf(grid, 2).Index)
+        Assert.Empty(Ui.Messages)
+        Assert.True(IsDBNull(ReadValue("SELECT Registered FROM dbo.Customers WHERE CustomerID = 1")))
+    End Sub
+
+    <Fact>
+    Public Sub NullCellLeftUnchangedShowsNothing()
+        Dim grid As DataGridViewEx = OpenEditWindow()
+        Dim row As DataGridViewRow = RowOf(grid, 3)
+        grid.CurrentCell = row.Cells("Balance")
+        grid.CurrentCell = row.Cells("Name")
+
+        Assert.Empty(Ui.Messages)
+        Assert.True(IsDBNull(row.Cells("Balance").Value))
+    End Sub
+
+    <Fact>
+    Public Sub EscapeAfterAnotherRowWasCommittedRestoresOwnValues()
+        Dim grid As DataGridViewEx = OpenEditWindow()
+        TypeInto(grid, RowOf(grid, 3).Cells("Rank"), "C")
+        Dim row As DataGridViewRow = RowOf(grid, 2)
+        LeaveRow(grid, row.Index)
+        Dim name As Object = row.Cells("Name").Value
+        TypeInto(grid, row.Cells("Name"), "変更")
+        grid.CurrentCell = row.Cells("Kana")
+        PressKey(grid, "ProcessDialogKey", Keys.Escape)
+
+        Assert.Equal(2, row.Cells("CustomerID").Value)
+        Assert.Equal(name, row.Cells("Name").Value)
+        LeaveRow(grid, RowOf(grid, 1).Index)
+        Assert.Empty(Ui.Messages)
     End Sub
 
 End Class

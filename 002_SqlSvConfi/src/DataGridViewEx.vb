@@ -18,6 +18,7 @@ Public Class DataGridViewEx
     End Property
 
     Private _RowEdited As Boolean = False '現在の行で値が変更されたか
+    Private _NewRowEditEnded As Boolean = False '新しい行のセルの編集が終了したか
 
     ''' <summary>
     ''' 現在の行に未コミットの変更があるか
@@ -43,6 +44,13 @@ Public Class DataGridViewEx
     ''' <remarks>Mono's grid never raises RowValidating; a cancelled validation keeps the row.</remarks>
     Protected Overrides Function SetCurrentCellAddressCore(ByVal columnIndex As Integer, ByVal rowIndex As Integer, ByVal setAnchorCellAddress As Boolean, ByVal validateCurrentCell As Boolean, ByVal throughMouseClick As Boolean) As Boolean
         Dim RowChanged As Boolean = CurrentCell Is Nothing OrElse rowIndex <> CurrentCell.RowIndex
+        ' Mono's EndEdit in the new row moves on to another new row at once, which would commit the
+        ' row after its first cell; the row stays current and is committed when it is left.
+        If _NewRowEditEnded Then
+            _NewRowEditEnded = False
+            Return False
+        End If
+        If CurrentCell IsNot Nothing AndAlso (RowChanged OrElse columnIndex <> CurrentCell.ColumnIndex) Then CancelUnchangedEdit()
         If CurrentCell IsNot Nothing AndAlso RowChanged Then
             ' As in .NET, the cell's edit ends before the row is validated.
             If IsCurrentCellInEditMode AndAlso Not EndEdit() Then Return False
@@ -50,10 +58,31 @@ Public Class DataGridViewEx
             OnRowValidating(e)
             If e.Cancel Then Return False
         End If
-        If Not MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick) Then Return False
+        ' The row left has been validated: the row entered starts clean, so OnRowEnter takes its copy.
         If RowChanged Then _RowEdited = False
+        If Not MyBase.SetCurrentCellAddressCore(columnIndex, rowIndex, setAnchorCellAddress, validateCurrentCell, throughMouseClick) Then Return False
         Return True
     End Function
+
+    ''' <summary>
+    ''' 値が変更されていないセルの編集を、コミットせずに終了する
+    ''' </summary>
+    ''' <remarks>
+    ''' Mono's EndEdit parses and commits the editing text even when it was not changed (.NET commits
+    ''' only a changed cell), so an unchanged NULL cell would fail to parse.
+    ''' </remarks>
+    Private Sub CancelUnchangedEdit()
+        ' In the new row Mono's CancelEdit cancels the row and leaves the grid broken.
+        If _GridTextBox Is Nothing OrElse _GridTextBox.EditingControlValueChanged OrElse CurrentRow.IsNewRow Then Exit Sub
+        RemoveHandler _GridTextBox.TextChanged, AddressOf DataGridViewTextBox_TextChanged
+        _GridTextBox = Nothing
+        CancelEdit()
+    End Sub
+
+    Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
+        CancelUnchangedEdit()
+        MyBase.OnMouseDown(e)
+    End Sub
 
     ''' <summary>
     ''' DBNULL表示用のイベント(継承時はOverrideする)
@@ -102,6 +131,7 @@ Public Class DataGridViewEx
         End If
 
 
+        _NewRowEditEnded = Rows(e.RowIndex).IsNewRow
         MyBase.OnCellEndEdit(e)
 
     End Sub
@@ -201,6 +231,7 @@ Public Class DataGridViewEx
 
                 ' The edit is committed first so the editing control does not write its text over
                 ' the new value.
+                CancelUnchangedEdit()
                 EndEdit()
                 CurrentCell.Value = DBNull.Value
                 ' If the cell did not keep DBNull, Nothing is stored instead.
