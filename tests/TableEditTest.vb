@@ -115,6 +115,7 @@ Partial Public Class SqlSvConfiTest
         LeaveRow(grid, RowOf(grid, 1).Index)
         Assert.Empty(Ui.Messages)
         Assert.Equal("高橋 三郎", ReadValue("SELECT Name FROM dbo.Customers WHERE CustomerID = 60"))
+        Assert.Equal(60, grid.Rows(grid.NewRowIndex - 1).Cells("CustomerID").Value)
     End Sub
 
     <Fact>

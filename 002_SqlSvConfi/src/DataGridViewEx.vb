@@ -56,6 +56,8 @@ Public Class DataGridViewEx
             If IsCurrentCellInEditMode AndAlso Not EndEdit() Then Return False
             Dim e As New DataGridViewCellCancelEventArgs(CurrentCell.ColumnIndex, CurrentCell.RowIndex)
             OnRowValidating(e)
+            ' A new row committed by the binding source gets a second, unbound row in Mono's grid.
+            If DataSource IsNot Nothing AndAlso NewRowIndex > 0 AndAlso Rows(NewRowIndex - 1).DataBoundItem Is Nothing Then Rows.RemoveAt(NewRowIndex - 1)
             If e.Cancel Then Return False
         End If
         ' The row left has been validated: the row entered starts clean, so OnRowEnter takes its copy.
@@ -78,6 +80,14 @@ Public Class DataGridViewEx
         _GridTextBox = Nothing
         CancelEdit()
     End Sub
+
+    ''' <summary>
+    ''' セルの編集を終了する(値が変更されていないセルはコミットしない)
+    ''' </summary>
+    Public Shadows Function EndEdit() As Boolean
+        CancelUnchangedEdit()
+        Return MyBase.EndEdit()
+    End Function
 
     Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
         CancelUnchangedEdit()
@@ -231,7 +241,6 @@ Public Class DataGridViewEx
 
                 ' The edit is committed first so the editing control does not write its text over
                 ' the new value.
-                CancelUnchangedEdit()
                 EndEdit()
                 CurrentCell.Value = DBNull.Value
                 ' If the cell did not keep DBNull, Nothing is stored instead.
