@@ -57,7 +57,8 @@ Public Class DataGridViewEx
             Dim e As New DataGridViewCellCancelEventArgs(CurrentCell.ColumnIndex, CurrentCell.RowIndex)
             OnRowValidating(e)
             ' A new row committed by the binding source gets a second, unbound row in Mono's grid.
-            If DataSource IsNot Nothing AndAlso NewRowIndex > 0 AndAlso Rows(NewRowIndex - 1).DataBoundItem Is Nothing Then Rows.RemoveAt(NewRowIndex - 1)
+            Dim Extra As Integer = NewRowIndex - 1
+            If DataSource IsNot Nothing AndAlso Extra > CurrentCell.RowIndex AndAlso Rows(Extra).DataBoundItem Is Nothing Then Rows.RemoveAt(Extra)
             If e.Cancel Then Return False
         End If
         ' The row left has been validated: the row entered starts clean, so OnRowEnter takes its copy.
