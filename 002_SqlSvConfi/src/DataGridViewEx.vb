@@ -19,17 +19,18 @@ Public Class DataGridViewEx
 
     Private _RowEdited As Boolean = False '現在の行で値が変更されたか
     Private _NewRowEditEnded As Boolean = False '新しい行のセルの編集が終了したか
+    Private _RowCancelling As Boolean = False '追加中の行を取り消しているか
 
     ''' <summary>
     ''' 現在の行に未コミットの変更があるか
     ''' </summary>
     ''' <remarks>
-    ''' Mono's grid reports only the cell being edited; a value changed in the current row since it
-    ''' was entered counts here too, until another row becomes current.
+    ''' Mono's grid never reports the cell being typed into; that text, and a value changed in the
+    ''' current row since it was entered, count here, until another row becomes current.
     ''' </remarks>
     Public Shadows ReadOnly Property IsCurrentRowDirty() As Boolean
         Get
-            Return _RowEdited OrElse MyBase.IsCurrentRowDirty
+            Return _RowEdited OrElse MyBase.IsCurrentRowDirty OrElse (_GridTextBox IsNot Nothing AndAlso _GridTextBox.EditingControlValueChanged)
         End Get
     End Property
 
@@ -43,6 +44,8 @@ Public Class DataGridViewEx
     ''' </summary>
     ''' <remarks>Mono's grid never raises RowValidating; a cancelled validation keeps the row.</remarks>
     Protected Overrides Function SetCurrentCellAddressCore(ByVal columnIndex As Integer, ByVal rowIndex As Integer, ByVal setAnchorCellAddress As Boolean, ByVal validateCurrentCell As Boolean, ByVal throughMouseClick As Boolean) As Boolean
+        ' While a row being added is cancelled, Mono's grid moves the current cell as its rows change.
+        If _RowCancelling Then Return False
         Dim RowChanged As Boolean = CurrentCell Is Nothing OrElse rowIndex <> CurrentCell.RowIndex
         ' Mono's EndEdit in the new row moves on to another new row at once, which would commit the
         ' row after its first cell; the row stays current and is committed when it is left.
@@ -72,23 +75,56 @@ Public Class DataGridViewEx
     ''' </summary>
     ''' <remarks>
     ''' Mono's EndEdit parses and commits the editing text even when it was not changed (.NET commits
-    ''' only a changed cell), so an unchanged NULL cell would fail to parse.
+    ''' only a changed cell), so an unchanged NULL cell would fail to parse. A cell of the new row
+    ''' left untouched leaves the row being added untouched, and that row is cancelled.
     ''' </remarks>
-    Private Sub CancelUnchangedEdit()
-        ' In the new row Mono's CancelEdit cancels the row and leaves the grid broken.
-        If _GridTextBox Is Nothing OrElse _GridTextBox.EditingControlValueChanged OrElse CurrentRow.IsNewRow Then Exit Sub
-        RemoveHandler _GridTextBox.TextChanged, AddressOf DataGridViewTextBox_TextChanged
-        _GridTextBox = Nothing
+    Private Sub CancelUnchangedEdit(Optional ByVal KeepNewRow As Boolean = False)
+        If _GridTextBox Is Nothing OrElse _GridTextBox.EditingControlValueChanged Then Exit Sub
+        ' EndEdit (Ctrl+0) ends the edit of the new row's cell without cancelling the row.
+        If KeepNewRow AndAlso CurrentRow.IsNewRow Then Exit Sub
         CancelEdit()
     End Sub
+
+    ''' <summary>
+    ''' セルの編集を取り消す(新しい行では追加中の行を取り消す)
+    ''' </summary>
+    ''' <remarks>
+    ''' In the new row Mono's CancelEdit cancels the row being added and moves the current cell while
+    ''' the rows change; those moves are refused, and the next move leaves the cancelled row.
+    ''' </remarks>
+    Public Shadows Function CancelEdit() As Boolean
+        If _GridTextBox IsNot Nothing Then RemoveHandler _GridTextBox.TextChanged, AddressOf DataGridViewTextBox_TextChanged
+        _GridTextBox = Nothing
+        _RowCancelling = CurrentRow.IsNewRow
+        CancelEdit = MyBase.CancelEdit()
+        _RowCancelling = False
+    End Function
 
     ''' <summary>
     ''' セルの編集を終了する(値が変更されていないセルはコミットしない)
     ''' </summary>
     Public Shadows Function EndEdit() As Boolean
-        CancelUnchangedEdit()
+        CancelUnchangedEdit(True)
         Return MyBase.EndEdit()
     End Function
+
+    ''' <summary>
+    ''' 新しい行に入った時、行をバインド先に追加する
+    ''' </summary>
+    ''' <remarks>
+    ''' Mono's grid replaces the new row's placeholder, the current cell, with the row added to the
+    ''' binding; unless the current cell has left the placeholder by then, the grid cancels that row at
+    ''' once (and adds another). The current cell waits on the row above.
+    ''' </remarks>
+    Protected Overrides Sub OnUserAddedRow(ByVal e As DataGridViewRowEventArgs)
+        If e.Row.Index > 0 Then CurrentCell = Rows(e.Row.Index - 1).Cells(CurrentCell.ColumnIndex) Else CurrentCell = Nothing
+        MyBase.OnUserAddedRow(e)
+    End Sub
+
+    Protected Overrides Sub OnCellLeave(ByVal e As DataGridViewCellEventArgs)
+        ' The current cell of a cancelled row being added is no longer in the grid (ColumnIndex -1).
+        If e.ColumnIndex >= 0 Then MyBase.OnCellLeave(e)
+    End Sub
 
     Protected Overrides Sub OnMouseDown(ByVal e As MouseEventArgs)
         CancelUnchangedEdit()
@@ -256,8 +292,22 @@ Public Class DataGridViewEx
 
                     '新規行なら行を削除
                     If _DataRow.Tag = True Then
-                        Rows.RemoveAt(CurrentRow.Index)
+                        ' The row's item goes from the binding (Mono's Rows.RemoveAt removes only the
+                        ' grid row); in the new row Mono's CancelEdit cancels it. The current cell then
+                        ' goes to the new row.
+                        Dim Column As Integer = CurrentCell.ColumnIndex
+                        _RowEdited = False
+                        Dim NewRow As Boolean = CurrentRow.IsNewRow
+                        CancelEdit()
+                        If Not NewRow Then
+                            _RowCancelling = True
+                            BindingContext(DataSource, DataMember).RemoveAt(CurrentRow.Index)
+                            _RowCancelling = False
+                        End If
+                        CurrentCell = Rows(NewRowIndex).Cells(Column)
                     Else
+                        ' The cell being typed into gets its value back too.
+                        CancelEdit()
 
                         ' Cells are restored by index from the snapshot, which assumes the same
                         ' column count as when the row was entered; error texts are cleared.
