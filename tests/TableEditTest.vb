@@ -44,6 +44,12 @@ Partial Public Class SqlSvConfiTest
         If method = "OnPreviewKeyDown" Then m.Invoke(grid, {New PreviewKeyDownEventArgs(key)}) Else m.Invoke(grid, {key})
     End Sub
 
+    ''' <summary>Clicks a cell as the mouse does: the grid ends or cancels the edit, then moves.</summary>
+    Private Shared Sub ClickCell(ByVal grid As DataGridViewEx, ByVal cell As DataGridViewCell)
+        Dim r As System.Drawing.Rectangle = grid.GetCellDisplayRectangle(cell.ColumnIndex, cell.RowIndex, False)
+        grid.GetType().GetMethod("OnMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {New MouseEventArgs(MouseButtons.Left, 1, r.X + r.Width \ 2, r.Y + r.Height \ 2, 0)})
+    End Sub
+
     <Fact>
     Public Sub ChangedRowIsCommittedWhenLeft()
         Dim grid As DataGridViewEx = OpenEditWindow()
@@ -155,6 +161,82 @@ Partial Public Class SqlSvConfiTest
         Assert.Equal(name, row.Cells("Name").Value)
         LeaveRow(grid, RowOf(grid, 1).Index)
         Assert.Empty(Ui.Messages)
+    End Sub
+
+    <Fact>
+    Public Sub EscapeCancelsTheTextBeingTyped()
+        Dim grid As DataGridViewEx = OpenEditWindow()
+        Dim row As DataGridViewRow = RowOf(grid, 2)
+        ClickCell(grid, row.Cells("Name"))
+        grid.EditingControl.Text = "入力中"
+        PressKey(grid, "ProcessDialogKey", Keys.Escape)
+        ClickCell(grid, RowOf(grid, 1).Cells("Name"))
+        Assert.Empty(Ui.Messages)
+        Assert.Equal("佐藤 花子", ReadValue("SELECT Name FROM dbo.Customers WHERE CustomerID = 2"))
+
+        ' A value refused by the DataError box is cancelled with Esc, as the box says.
+        ClickCell(grid, row.Cells("Balance"))
+        grid.EditingControl.Text = "abc"
+        ClickCell(grid, RowOf(grid, 1).Cells("Balance"))
+        Assert.Single(Ui.Messages, Function(m) m.StartsWith("セルの値が無効です"))
+        PressKey(grid, "ProcessDialogKey", Keys.Escape)
+        ClickCell(grid, RowOf(grid, 3).Cells("Balance"))
+        Assert.Single(Ui.Messages)
+        Assert.Equal(3, grid.CurrentCell.OwningRow.Cells("CustomerID").Value)
+        Assert.Equal(0D, CDec(ReadValue("SELECT Balance FROM dbo.Customers WHERE CustomerID = 2")))
+    End Sub
+
+    <Fact>
+    Public Sub NewRowLeftUntouchedShowsNothingAndWritesNothing()
+        Dim grid As DataGridViewEx = OpenEditWindow()
+        Dim count As Object = ReadValue("SELECT COUNT(*) FROM dbo.Customers")
+        Dim rows As Integer = grid.Rows.Count
+        ' Entered from the last row, then from its own cells.
+        ClickCell(grid, grid.Rows(grid.NewRowIndex - 1).Cells("Name"))
+        ClickCell(grid, grid.Rows(grid.NewRowIndex).Cells("CustomerID"))
+        ClickCell(grid, grid.Rows(grid.NewRowIndex).Cells("Name"))
+        ClickCell(grid, RowOf(grid, 1).Cells("Name"))
+
+        Assert.Empty(Ui.Messages)
+        Assert.Equal(rows, grid.Rows.Count)
+        Assert.True(grid.Rows(rows - 1).IsNewRow)
+        Assert.Equal(count, ReadValue("SELECT COUNT(*) FROM dbo.Customers"))
+    End Sub
+
+    <Fact>
+    Public Sub EscapeRemovesRowBeingAdded()
+        Dim grid As DataGridViewEx = OpenEditWindow()
+        Dim count As Object = ReadValue("SELECT COUNT(*) FROM dbo.Customers")
+        Dim rows As Integer = grid.Rows.Count
+        Dim added As Integer = grid.NewRowIndex
+        ' Esc in its first cell, and after a cell of it was committed.
+        ClickCell(grid, grid.Rows(added).Cells("CustomerID"))
+        grid.EditingControl.Text = "70"
+        PressKey(grid, "ProcessDialogKey", Keys.Escape)
+        ClickCell(grid, grid.Rows(added).Cells("CustomerID"))
+        grid.EditingControl.Text = "71"
+        ClickCell(grid, grid.Rows(added).Cells("Name"))
+        grid.EditingControl.Text = "小林"
+        PressKey(grid, "ProcessDialogKey", Keys.Escape)
+        ClickCell(grid, RowOf(grid, 1).Cells("Name"))
+        Assert.Empty(Ui.Messages)
+        Assert.Equal(rows, grid.Rows.Count)
+
+        ' Esc after the row was refused.
+        ClickCell(grid, grid.Rows(added).Cells("Name"))
+        grid.EditingControl.Text = "野田"
+        ClickCell(grid, RowOf(grid, 1).Cells("Name"))
+        Assert.Single(Ui.Messages, Function(m) m.Contains("コミットされませんでした"))
+        PressKey(grid, "ProcessDialogKey", Keys.Escape)
+        Assert.Single(Ui.Messages)
+
+        ClickCell(grid, RowOf(grid, 2).Cells("Kana"))
+        grid.EditingControl.Text = "サトウ"
+        ClickCell(grid, RowOf(grid, 1).Cells("Kana"))
+        Assert.Single(Ui.Messages)
+        Assert.Equal(rows, grid.Rows.Count)
+        Assert.Equal("サトウ", ReadValue("SELECT Kana FROM dbo.Customers WHERE CustomerID = 2"))
+        Assert.Equal(count, ReadValue("SELECT COUNT(*) FROM dbo.Customers"))
     End Sub
 
 End Class
