@@ -167,12 +167,13 @@ Partial Public Class SqlSvConfiTest
     Public Sub EscapeCancelsTheTextBeingTyped()
         Dim grid As DataGridViewEx = OpenEditWindow()
         Dim row As DataGridViewRow = RowOf(grid, 2)
+        Dim name As Object = row.Cells("Name").Value
         ClickCell(grid, row.Cells("Name"))
         grid.EditingControl.Text = "入力中"
         PressKey(grid, "ProcessDialogKey", Keys.Escape)
         ClickCell(grid, RowOf(grid, 1).Cells("Name"))
         Assert.Empty(Ui.Messages)
-        Assert.Equal("佐藤 花子", ReadValue("SELECT Name FROM dbo.Customers WHERE CustomerID = 2"))
+        Assert.Equal(name, ReadValue("SELECT Name FROM dbo.Customers WHERE CustomerID = 2"))
 
         ' A value refused by the DataError box is cancelled with Esc, as the box says.
         ClickCell(grid, row.Cells("Balance"))
