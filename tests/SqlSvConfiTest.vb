@@ -52,6 +52,16 @@ Partial Public Class SqlSvConfiTest
         Return main.MdiChildren(0)
     End Function
 
+    Protected Sub ExecuteSql(ByVal ParamArray statements() As String)
+        Dim cn As New SqlConnect(Server.DataSource, 1, "sa", SqlServerStandIn.Password)
+        cn.Open(Nothing)
+        cn.ChangeCatalog("SampleDB")
+        For Each statement As String In statements
+            cn.Execute(statement)
+        Next
+        cn.Close()
+    End Sub
+
     Private Shared Function StartMain() As frmMain
         Dim main As New frmMain
         main.Show()
@@ -102,6 +112,41 @@ Partial Public Class SqlSvConfiTest
         Assert.True(DialogWatcher.WaitFor(Function() result IsNot Nothing))
         Assert.False(result.Connected)
         Assert.Equal(18456, result.ex.Number)
+
+        ' A server name that SqlClient refuses with another exception than SqlException.
+        Dim login As New frmLogin
+        login.Show()
+        login.cboDataSource.Text = "np:localhost"
+        login.btnConnect.PerformClick()
+        Assert.True(DialogWatcher.WaitFor(Function() login.btnConnect.Enabled OrElse login.DialogResult = DialogResult.OK))
+        Assert.NotEqual(DialogResult.OK, login.DialogResult)
+        Assert.Contains(Ui.Messages, Function(m) m.StartsWith("np:localhost に接続できません"))
+    End Sub
+
+    <Fact>
+    Public Sub ProgressBarStartsAgainRightAfterItStopped()
+        Dim bar As New WaitProgressBar
+        bar.Size = New System.Drawing.Size(200, 10)
+        bar.ProgStart()
+        bar.ProgEnd()
+        bar.ProgStart()
+        Assert.True(DialogWatcher.WaitFor(Function() bar.Controls(0).Left > 0), "the bar did not move")
+        bar.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub ServerSearchReportsOnTheFormsThread()
+        ' The check that .NET makes under a debugger: controls are touched only from their own thread.
+        Control.CheckForIllegalCrossThreadCalls = True
+        Try
+            Dim find As New frmServerFind
+            find.Show()
+            ' Mono has no SqlDataSourceEnumerator.GetDataSources: the search ends with its message.
+            Assert.True(DialogWatcher.WaitFor(Function() Ui.Messages.Count > 0 AndAlso Not find.UseWaitCursor, 8000))
+            Assert.Equal(0, find.trvDataSource.Nodes.Count)
+        Finally
+            Control.CheckForIllegalCrossThreadCalls = False
+        End Try
     End Sub
 
     <Fact>
@@ -166,6 +211,17 @@ Partial Public Class SqlSvConfiTest
         contents.dgvContensData.CurrentCell = contents.dgvContensData.Rows(2).Cells("Price")
         Assert.Equal("単価", main.lblComment.Text)
         Assert.Equal("decimal(10, 2)", main.lblDataType.Text)
+    End Sub
+
+    <Fact>
+    Public Sub ContentsOfTableNamedWithReservedWord()
+        ExecuteSql("CREATE TABLE dbo.[Group] (GroupID int NOT NULL, CONSTRAINT PK_Group PRIMARY KEY (GroupID))",
+                   "INSERT INTO dbo.[Group] (GroupID) VALUES (1)")
+        Dim main As frmMain = OpenMainWindow()
+        Dim contents As frmTableContents = DirectCast(OpenTableWindow(main, "dbo.Group", main.mnuContents), frmTableContents)
+
+        Assert.Empty(Ui.Messages.Where(Function(m) m.Contains("取得できません")))
+        Assert.Equal(1, contents.dgvContensData.Rows.Count)
     End Sub
 
     <Fact>

@@ -93,6 +93,30 @@ Partial Public Class SqlSvConfiTest
     End Sub
 
     <Fact>
+    Public Sub RefusedDeleteIsReportedAndRowStays()
+        ExecuteSql("CREATE TABLE dbo.Orders (OrderID int NOT NULL, CustomerID int NOT NULL, CONSTRAINT PK_Orders PRIMARY KEY (OrderID)," &
+                   " CONSTRAINT FK_Orders_Customers FOREIGN KEY (CustomerID) REFERENCES dbo.Customers (CustomerID))",
+                   "INSERT INTO dbo.Orders (OrderID, CustomerID) VALUES (1, 1)")
+        Dim grid As DataGridViewEx = OpenEditWindow()
+        Dim rows As Integer = grid.Rows.Count
+
+        Ui.Answer = DialogResult.Yes
+        grid.ClearSelection()
+        RowOf(grid, 1).Selected = True
+        PressKey(grid, "OnPreviewKeyDown", Keys.Delete)
+        Assert.Contains(Ui.Messages, Function(m) m.StartsWith("行を削除できません") AndAlso m.Contains("547"))
+        Assert.Equal(rows, grid.Rows.Count)
+        Assert.Equal("山田 太郎", RowOf(grid, 1).Cells("Name").Value)
+        Assert.Equal(1L, ReadValue("SELECT COUNT(*) FROM dbo.Customers WHERE CustomerID = 1"))
+
+        ' The refused delete is not pending: leaving a row sends nothing.
+        Ui.Messages.Clear()
+        LeaveRow(grid, RowOf(grid, 2).Index)
+        LeaveRow(grid, RowOf(grid, 3).Index)
+        Assert.Empty(Ui.Messages)
+    End Sub
+
+    <Fact>
     Public Sub CtrlZeroSetsNullAndEscapeRestoresRow()
         Dim grid As DataGridViewEx = OpenEditWindow()
         Dim row As DataGridViewRow = RowOf(grid, 1)

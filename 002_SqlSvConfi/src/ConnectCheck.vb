@@ -58,6 +58,7 @@ Public Class ConnectCheck
         Inherits EventArgs
         Private _Connected As Boolean
         Private _ex As SqlException
+        Private _Error As Exception
 
         Public ReadOnly Property Connected() As Boolean
             Get
@@ -71,9 +72,19 @@ Public Class ConnectCheck
             End Get
         End Property
 
-        Public Sub New(ByVal Connected As Boolean, ByVal ex As SqlException)
+        ''' <summary>
+        ''' The error of a failed check that is not a SqlException (ex is then Nothing).
+        ''' </summary>
+        Public ReadOnly Property [Error]() As Exception
+            Get
+                Return _Error
+            End Get
+        End Property
+
+        Public Sub New(ByVal Connected As Boolean, ByVal ex As SqlException, Optional ByVal [Error] As Exception = Nothing)
             _Connected = Connected
             _ex = ex
+            _Error = [Error]
         End Sub
     End Class
 
@@ -142,11 +153,11 @@ Public Class ConnectCheck
         Private Sub _bgwConnect_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles _bgwConnect.RunWorkerCompleted
 
             If _Cancel = False Then
-                If _ex Is Nothing Then
-                    ' Connected is True only when Open and Close raised no SqlException.
+                If _ex Is Nothing AndAlso e.Error Is Nothing Then
+                    ' Connected is True only when Open and Close raised no exception.
                     OnCheckedEnd(New CheckedEndEventArgs(True, _ex))
                 Else
-                    OnCheckedEnd(New CheckedEndEventArgs(False, _ex))
+                    OnCheckedEnd(New CheckedEndEventArgs(False, _ex, e.Error))
                 End If
             End If
 

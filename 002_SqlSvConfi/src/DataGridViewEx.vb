@@ -20,6 +20,7 @@ Public Class DataGridViewEx
     Private _RowEdited As Boolean = False '現在の行で値が変更されたか
     Private _NewRowEditEnded As Boolean = False '新しい行のセルの編集が終了したか
     Private _RowCancelling As Boolean = False '追加中の行を取り消しているか
+    Private _NullFont As Font = Nothing 'NULL表示用のフォント（書式設定のたびに作らない）
 
     ''' <summary>
     ''' 現在の行に未コミットの変更があるか
@@ -141,11 +142,13 @@ Public Class DataGridViewEx
         If e.FormattingApplied Then Exit Sub
 
         If e.Value Is DBNull.Value Then
-            e.CellStyle.Font = New Font(e.CellStyle.Font, FontStyle.Italic)
+            If _NullFont Is Nothing Then _NullFont = New Font(e.CellStyle.Font, FontStyle.Italic)
+            e.CellStyle.Font = _NullFont
             e.Value = "NULL"
             e.FormattingApplied = True
         ElseIf Rows(e.RowIndex).IsNewRow Then
-            e.CellStyle.Font = New Font(e.CellStyle.Font, FontStyle.Italic)
+            If _NullFont Is Nothing Then _NullFont = New Font(e.CellStyle.Font, FontStyle.Italic)
+            e.CellStyle.Font = _NullFont
             e.Value = "NULL"
             e.FormattingApplied = True
         End If

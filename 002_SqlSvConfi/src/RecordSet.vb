@@ -55,7 +55,7 @@ Public Class RecordSet
   Public ReadOnly Property ColumnCount() As Integer
     Get
       If Tables(_TableName).Rows.Count = 0 Then
-        Return 0
+        Return Tables(_TableName).Columns.Count
       Else
         Return Tables(_TableName).Rows(0).ItemArray.Length
       End If

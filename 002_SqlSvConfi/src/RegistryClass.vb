@@ -26,7 +26,12 @@ Public Class RegistryClass
     End If
 
     ' 値を取得する
-    Return _ReadRegKey.GetValue(name, defaultValue)
+    Dim Value As Object = _ReadRegKey.GetValue(name, defaultValue)
+
+    ' 閉じる
+    _ReadRegKey.Close()
+
+    Return Value
 
   End Function
 
@@ -52,7 +57,12 @@ Public Class RegistryClass
     End If
 
     ' 値を取得する
-    Return _ReadRegKey.GetSubKeyNames()
+    Dim SubKeyNames() As String = _ReadRegKey.GetSubKeyNames()
+
+    ' 閉じる
+    _ReadRegKey.Close()
+
+    Return SubKeyNames
 
   End Function
 

@@ -40,6 +40,8 @@ Public Class SqlSvConfi_Class
 
     Dim Sql As New SqlString
 
+    ' "スキーマ名.テーブル名" から両方を取り出す（同名のテーブルが別のスキーマにあっても混ざらないように）
+    Dim SchemaName As String = TableName.Substring(0, TableName.IndexOf(".") + 1).TrimEnd("."c)
     TableName = TableName.Substring(TableName.IndexOf(".") + 1)
 
     If SqlCn.Is2000 Then
@@ -60,20 +62,24 @@ Public Class SqlSvConfi_Class
 
       Sql.Add(" INNER JOIN INFORMATION_SCHEMA.COLUMNS AS TT_ColumnsSub")
       Sql.Add("    ON TT_Tables.name  = TT_ColumnsSub.TABLE_NAME")
+      Sql.Add("   AND USER_NAME(TT_Tables.uid) = TT_ColumnsSub.TABLE_SCHEMA")
       Sql.Add("   AND TT_Columns.name = TT_ColumnsSub.COLUMN_NAME")
 
       Sql.Add("  LEFT JOIN sysproperties AS TT_Comments")
       Sql.Add("    ON TT_Tables.id  = TT_Comments.id")
       Sql.Add("   AND TT_Columns.colid = TT_Comments.smallid")
+      Sql.Add("   AND TT_Comments.type = 4 AND TT_Comments.name = 'MS_Description'")
 
-      Sql.Add("  LEFT JOIN (SELECT INFORMATION_SCHEMA.KEY_COLUMN_USAGE.TABLE_NAME,")
+      Sql.Add("  LEFT JOIN (SELECT INFORMATION_SCHEMA.KEY_COLUMN_USAGE.TABLE_SCHEMA, INFORMATION_SCHEMA.KEY_COLUMN_USAGE.TABLE_NAME,")
       Sql.Add("                    INFORMATION_SCHEMA.KEY_COLUMN_USAGE.COLUMN_NAME")
       Sql.Add("               FROM INFORMATION_SCHEMA.KEY_COLUMN_USAGE")
       Sql.Add("              WHERE LEFT(INFORMATION_SCHEMA.KEY_COLUMN_USAGE.CONSTRAINT_NAME, 3) = 'PK_') AS TT_PrimaryKey")
       Sql.Add("    ON TT_Tables.name  = TT_PrimaryKey.TABLE_NAME")
+      Sql.Add("   AND USER_NAME(TT_Tables.uid) = TT_PrimaryKey.TABLE_SCHEMA")
       Sql.Add("   AND TT_Columns.name = TT_PrimaryKey.COLUMN_NAME")
 
       Sql.Add(" WHERE TT_Tables.name = '" + TableName.Replace("'", "''") + "'")
+      Sql.Add("   AND USER_NAME(TT_Tables.uid) = '" + SchemaName.Replace("'", "''") + "'")
 
       Sql.Add(" ORDER BY TT_Columns.colid")
 
@@ -94,20 +100,24 @@ Public Class SqlSvConfi_Class
 
       Sql.Add(" INNER JOIN INFORMATION_SCHEMA.COLUMNS AS TT_ColumnsSub")
       Sql.Add("    ON TT_Tables.name  = TT_ColumnsSub.TABLE_NAME")
+      Sql.Add("   AND SCHEMA_NAME(TT_Tables.schema_id) = TT_ColumnsSub.TABLE_SCHEMA")
       Sql.Add("   AND TT_Columns.name = TT_ColumnsSub.COLUMN_NAME")
 
       Sql.Add("  LEFT JOIN sys.extended_properties AS TT_Comments")
       Sql.Add("    ON TT_Tables.object_id  = TT_Comments.major_id")
       Sql.Add("   AND TT_Columns.column_id = TT_Comments.minor_id")
+      Sql.Add("   AND TT_Comments.class = 1 AND TT_Comments.name = 'MS_Description'")
 
-      Sql.Add("  LEFT JOIN (SELECT INFORMATION_SCHEMA.KEY_COLUMN_USAGE.TABLE_NAME,")
+      Sql.Add("  LEFT JOIN (SELECT INFORMATION_SCHEMA.KEY_COLUMN_USAGE.TABLE_SCHEMA, INFORMATION_SCHEMA.KEY_COLUMN_USAGE.TABLE_NAME,")
       Sql.Add("                    INFORMATION_SCHEMA.KEY_COLUMN_USAGE.COLUMN_NAME")
       Sql.Add("               FROM INFORMATION_SCHEMA.KEY_COLUMN_USAGE")
       Sql.Add("              WHERE LEFT(INFORMATION_SCHEMA.KEY_COLUMN_USAGE.CONSTRAINT_NAME, 3) = 'PK_') AS TT_PrimaryKey")
       Sql.Add("    ON TT_Tables.name  = TT_PrimaryKey.TABLE_NAME")
+      Sql.Add("   AND SCHEMA_NAME(TT_Tables.schema_id) = TT_PrimaryKey.TABLE_SCHEMA")
       Sql.Add("   AND TT_Columns.name = TT_PrimaryKey.COLUMN_NAME")
 
       Sql.Add(" WHERE TT_Tables.name = '" + TableName.Replace("'", "''") + "'")
+      Sql.Add("   AND SCHEMA_NAME(TT_Tables.schema_id) = '" + SchemaName.Replace("'", "''") + "'")
 
       Sql.Add(" ORDER BY TT_Columns.column_id")
 

@@ -74,6 +74,13 @@ Public Class WaitProgressBar
 
         ProgPointClear()
         _IsStartProgress = True
+        ' ProgEnd waits only for the loop to end: the worker stays busy until its completion has
+        ' been posted back, so a start right after ProgEnd runs on a new worker.
+        If _bgwProg.IsBusy Then
+            _bgwProg = New BackgroundWorker
+            _bgwProg.WorkerReportsProgress = True
+            _bgwProg.WorkerSupportsCancellation = True
+        End If
         _bgwProg.RunWorkerAsync()
 
     End Sub

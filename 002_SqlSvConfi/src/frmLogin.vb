@@ -213,7 +213,12 @@ Public Class frmLogin
             Me.DialogResult = Windows.Forms.DialogResult.OK
 
         Else
-            SysClass.ErrorMessageBox(Me, cboDataSource.Text & " に接続できません。", e.ex)
+            If e.ex Is Nothing Then
+                ' An error other than a SqlException has no SQL Server error number.
+                MessageBox.Show(Me, cboDataSource.Text & " に接続できません。" & vbCrLf & vbCrLf & e.Error.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Else
+                SysClass.ErrorMessageBox(Me, cboDataSource.Text & " に接続できません。", e.ex)
+            End If
             ' A failed check reuses the cancel path to stop the bar and re-enable Connect.
             btnCancel_Click(btnCancel, New EventArgs)
         End If

@@ -25,7 +25,9 @@ Public Class frmServerFind
     ''' <summary>フォーム表示時処理</summary>
     Private Sub frmServerFind_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
         ' Started on Shown rather than Load so the dialog and its waiting label are painted before
-        ' the search runs.
+        ' the search runs. The cursors are set here, on the form's own thread, not in DoWork.
+        Cursor.Current = Cursors.WaitCursor
+        Me.UseWaitCursor = True
         Me.FindServer.RunWorkerAsync()
     End Sub
 
@@ -43,8 +45,6 @@ Public Class frmServerFind
     ''' <summary>サーバー一覧取得処理</summary>
     Private Sub FindServer_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles FindServer.DoWork
 
-        Cursor.Current = Cursors.WaitCursor
-        Me.UseWaitCursor = True
         Try
             Dim instance As SqlDataSourceEnumerator = SqlDataSourceEnumerator.Instance
             _ServerList = instance.GetDataSources
@@ -53,8 +53,17 @@ Public Class frmServerFind
             ' worker; 100 is only a signal.
             FindServer.ReportProgress(100)
         Catch ex As Exception
-            MessageBox.Show(ex.Message, "サーバー一覧の取得", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            ' Shown in RunWorkerCompleted: a message box opened here would touch the form's
+            ' controls from the worker thread.
+            e.Result = ex
         End Try
+    End Sub
+
+    ''' <summary>サーバー一覧取得終了時処理</summary>
+    Private Sub FindServer_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles FindServer.RunWorkerCompleted
+        If e.Result IsNot Nothing Then
+            MessageBox.Show(CType(e.Result, Exception).Message, "サーバー一覧の取得", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End If
         Me.UseWaitCursor = False
 
         Cursor.Current = Cursors.Default

@@ -408,7 +408,19 @@ Public Class frmTableContents
                                 End If
                             Next
 
-                            _DataAdapter.Update(CType(_BindingSource.DataSource, DataTable))
+                            Try
+                                _DataAdapter.Update(CType(_BindingSource.DataSource, DataTable))
+                            Catch ex As SqlClient.SqlException
+                                ' A refused delete brings its rows back, in the grid too, instead
+                                ' of leaving them pending as deleted.
+                                CType(_BindingSource.DataSource, DataTable).RejectChanges()
+                                _BindingSource.ResetBindings(False)
+                                SysClass.ErrorMessageBox(Me, "行を削除できません。", ex)
+                            Catch ex As System.Exception
+                                CType(_BindingSource.DataSource, DataTable).RejectChanges()
+                                _BindingSource.ResetBindings(False)
+                                MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            End Try
                         End If
                     End If
                 End With
@@ -573,8 +585,13 @@ Public Class frmTableContents
                 ' connection string.
                 _SqlCn.Close()
 
-                SQL.Sps(" SELECT " & Me.TableName & ".* " & _
-                    "FROM " & Me.TableName)
+                ' TableName is "schema.table"; each part is bracketed so that any name is read as
+                ' the name of that table.
+                Dim SchemaLength As Integer = Me.TableName.IndexOf(".") + 1
+                Dim QuotedName As String = "[" & Me.TableName.Substring(SchemaLength).Replace("]", "]]") & "]"
+                If SchemaLength > 0 Then QuotedName = "[" & Me.TableName.Substring(0, SchemaLength - 1).Replace("]", "]]") & "]." & QuotedName
+                SQL.Sps(" SELECT " & QuotedName & ".* " & _
+                    "FROM " & QuotedName)
 
                 ' Points the adapter's connection at the chosen database. This only happens if the
                 ' string contains exactly "Catalog=master"; otherwise it is used unchanged.
@@ -596,10 +613,12 @@ Public Class frmTableContents
                 dgvContensData.DataSource = _BindingSource
 
             Catch ex As SqlClient.SqlException
+                _SqlCn.Close()
                 DataClear()
 
                 SysClass.ErrorMessageBox(Me, "テーブルの内容を取得できません。", ex)
             Catch ex As System.Exception
+                _SqlCn.Close()
                 DataClear()
 
                 MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -620,7 +639,8 @@ Public Class frmTableContents
         If _UseEdit = False Then
             lblCount.Text = "/" & dgvContensData.Rows.Count
         Else
-            lblCount.Text = "/" & dgvContensData.Rows.Count - 1
+            ' A load that failed leaves no rows, not even the new row.
+            lblCount.Text = "/" & Math.Max(dgvContensData.Rows.Count - 1, 0)
         End If
     End Sub
 End Class

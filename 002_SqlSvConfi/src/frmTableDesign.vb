@@ -129,8 +129,10 @@ Public Class frmTableDesign
                 _SqlCn.Close()
 
             Catch Ex As SqlClient.SqlException
+                _SqlCn.Close()
                 SysClass.ErrorMessageBox(Me, "テーブルの情報を取得できません。", Ex)
             Catch Ex As Exception
+                _SqlCn.Close()
                 ' Errors other than SQL ones show their raw message under the window title.
                 MessageBox.Show(Ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Try

@@ -134,7 +134,10 @@ Public Class DbSession
         _Cn = New SqliteConnection("Data Source=" & _Engine.DatabaseFile(database) & ";Pooling=False")
         _Cn.Open()
         _Cn.CreateFunction(Of String, Long, String)("T_LEFT", Function(s, n) If(s Is Nothing, Nothing, s.Substring(0, CInt(Math.Min(s.Length, n)))))
+        ' Every table of the stand-in is in the one schema dbo (schema_id 1).
+        _Cn.CreateFunction(Of Long, String)("SCHEMA_NAME", Function(id) If(id = 1, "dbo", Nothing))
         Run("PRAGMA busy_timeout = 5000")
+        Run("PRAGMA foreign_keys = ON")
     End Sub
 
     ''' <summary>The reset-connection flag: back to the login's database and default SET options.</summary>
@@ -514,6 +517,7 @@ Public Class DbSession
         End If
         m = Regex.Match(message, "NOT NULL constraint failed: (\w+)\.(\w+)")
         If m.Success Then Return New SqlError(515, "Cannot insert the value NULL into column '" & m.Groups(2).Value & "', table '" & CurrentDatabase & ".dbo." & m.Groups(1).Value & "'; column does not allow nulls.")
+        If message.Contains("FOREIGN KEY constraint failed") Then Return New SqlError(547, "The statement conflicted with a FOREIGN KEY or REFERENCE constraint.")
         m = Regex.Match(message, "CHECK constraint failed: CK__conv__(\w+?)__")
         If m.Success Then Return New SqlError(245, "Conversion failed when converting the value to data type " & m.Groups(1).Value & ".")
         m = Regex.Match(message, "near ""([^""]*)"": syntax error")
