@@ -101,11 +101,17 @@ Partial Public Class SqlSvConfiTest
         Dim rows As Integer = grid.Rows.Count
 
         Ui.Answer = DialogResult.Yes
+        ' As in the program: the grid has been left with the first row's cell in edit (Mono then
+        ' commits it, and the row counts as edited), and a click on the row header selects the row.
+        grid.CurrentCell = RowOf(grid, 1).Cells("CustomerID")
+        grid.BeginEdit(True)
+        grid.GetType().GetMethod("OnLeave", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(grid, {EventArgs.Empty})
         grid.ClearSelection()
         RowOf(grid, 1).Selected = True
         PressKey(grid, "OnPreviewKeyDown", Keys.Delete)
         Assert.Contains(Ui.Messages, Function(m) m.StartsWith("行を削除できません") AndAlso m.Contains("547"))
         Assert.Equal(rows, grid.Rows.Count)
+        Assert.False(grid.IsCurrentCellInEditMode, "an edit begun while the rows were rebound was kept")
         Assert.Equal("山田 太郎", RowOf(grid, 1).Cells("Name").Value)
         Assert.Equal(1L, ReadValue("SELECT COUNT(*) FROM dbo.Customers WHERE CustomerID = 1"))
 

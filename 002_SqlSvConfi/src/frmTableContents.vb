@@ -412,13 +412,16 @@ Public Class frmTableContents
                                 _DataAdapter.Update(CType(_BindingSource.DataSource, DataTable))
                             Catch ex As SqlClient.SqlException
                                 ' A refused delete brings its rows back, in the grid too, instead
-                                ' of leaving them pending as deleted.
+                                ' of leaving them pending as deleted; an edit begun while the rows
+                                ' were rebound is dropped.
                                 CType(_BindingSource.DataSource, DataTable).RejectChanges()
                                 _BindingSource.ResetBindings(False)
+                                If .IsCurrentCellInEditMode Then .CancelEdit()
                                 SysClass.ErrorMessageBox(Me, "行を削除できません。", ex)
                             Catch ex As System.Exception
                                 CType(_BindingSource.DataSource, DataTable).RejectChanges()
                                 _BindingSource.ResetBindings(False)
+                                If .IsCurrentCellInEditMode Then .CancelEdit()
                                 MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
                             End Try
                         End If

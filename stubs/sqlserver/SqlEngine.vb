@@ -137,7 +137,6 @@ Public Class DbSession
         ' Every table of the stand-in is in the one schema dbo (schema_id 1).
         _Cn.CreateFunction(Of Long, String)("SCHEMA_NAME", Function(id) If(id = 1, "dbo", Nothing))
         Run("PRAGMA busy_timeout = 5000")
-        Run("PRAGMA foreign_keys = ON")
     End Sub
 
     ''' <summary>The reset-connection flag: back to the login's database and default SET options.</summary>
