@@ -77,11 +77,7 @@ Partial Public Class SqlSvConfiTest
 
     <Fact>
     Public Sub DeleteRemovesSelectedRowsAfterConfirmation()
-        Dim cn As New SqlConnect(Server.DataSource, 1, "sa", SqlServerStandIn.Password)
-        cn.Open(Nothing)
-        cn.ChangeCatalog("SampleDB")
-        cn.Execute("INSERT INTO dbo.Customers (CustomerID, Name, Active) VALUES (50, N'削除用', 1)")
-        cn.Close()
+        ExecuteSql("INSERT INTO dbo.Customers (CustomerID, Name, Active) VALUES (50, N'削除用', 1)")
         Dim grid As DataGridViewEx = OpenEditWindow()
 
         Ui.Answer = DialogResult.Yes

@@ -410,19 +410,18 @@ Public Class frmTableContents
 
                             Try
                                 _DataAdapter.Update(CType(_BindingSource.DataSource, DataTable))
-                            Catch ex As SqlClient.SqlException
+                            Catch ex As System.Exception
                                 ' A refused delete brings its rows back, in the grid too, instead
                                 ' of leaving them pending as deleted; an edit begun while the rows
                                 ' were rebound is dropped.
                                 CType(_BindingSource.DataSource, DataTable).RejectChanges()
                                 _BindingSource.ResetBindings(False)
                                 If .IsCurrentCellInEditMode Then .CancelEdit()
-                                SysClass.ErrorMessageBox(Me, "行を削除できません。", ex)
-                            Catch ex As System.Exception
-                                CType(_BindingSource.DataSource, DataTable).RejectChanges()
-                                _BindingSource.ResetBindings(False)
-                                If .IsCurrentCellInEditMode Then .CancelEdit()
-                                MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                If TypeOf ex Is SqlClient.SqlException Then
+                                    SysClass.ErrorMessageBox(Me, "行を削除できません。", DirectCast(ex, SqlClient.SqlException))
+                                Else
+                                    MessageBox.Show(ex.Message, Me.Text, MessageBoxButtons.OK, MessageBoxIcon.Error)
+                                End If
                             End Try
                         End If
                     End If
