@@ -5,7 +5,7 @@
 Public Class DataGridViewEx
     Inherits DataGridView
 
-    Private _DataRow As DataGridViewRow '入力前のデータを保持
+    Private _BeforeEditRow As DataGridViewRow '入力前のデータを保持
     Private _GridTextBox As DataGridViewTextBoxEditingControl = Nothing
 
     ''' <summary>
@@ -13,7 +13,7 @@ Public Class DataGridViewEx
     ''' </summary>
     Public ReadOnly Property BeforeEditRow() As DataGridViewRow
         Get
-            Return _DataRow
+            Return _BeforeEditRow
         End Get
     End Property
 
@@ -204,8 +204,7 @@ Public Class DataGridViewEx
     Protected Overrides Function ProcessDialogKey(ByVal keyData As Keys) As Boolean
 
         Select Case keyData
-            ' Back Or LButton has the same value as Tab, so this case is Shift+Tab.
-            Case (Keys.Shift Or Keys.LButton Or Keys.Back)
+            Case Keys.Shift Or Keys.Tab
 
                 With Me
                     ' Only with a single cell selected and no whole rows; otherwise default
@@ -276,8 +275,8 @@ Public Class DataGridViewEx
                     End If
                 End With
 
-            ' ShiftKey Or Space equals D0, so both cases are Ctrl+0, on the top row or the keypad.
-            Case (Keys.ShiftKey Or Keys.Space Or Keys.Control), (Keys.NumPad0 Or Keys.Control)
+            ' Ctrl+0, on the top row or the keypad.
+            Case Keys.D0 Or Keys.Control, Keys.NumPad0 Or Keys.Control
 
                 ' The edit is committed first so the editing control does not write its text over
                 ' the new value.
@@ -294,7 +293,7 @@ Public Class DataGridViewEx
                 If IsCurrentRowDirty Then
 
                     '新規行なら行を削除
-                    If _DataRow.Tag = True Then
+                    If _BeforeEditRow.Tag = True Then
                         ' The row's item goes from the binding (Mono's Rows.RemoveAt removes only the
                         ' grid row); in the new row Mono's CancelEdit cancels it. The current cell then
                         ' goes to the new row.
@@ -316,11 +315,11 @@ Public Class DataGridViewEx
                         ' column count as when the row was entered; error texts are cleared.
                         For ii As Short = 0 To CurrentRow.Cells.Count - 1
                             With CurrentRow.Cells(ii)
-                                If _DataRow.Cells(ii).Value Is DBNull.Value Then
+                                If _BeforeEditRow.Cells(ii).Value Is DBNull.Value Then
                                     .Value = DBNull.Value
                                     If .Value IsNot DBNull.Value Then .Value = Nothing
                                 Else
-                                    .Value = _DataRow.Cells(ii).Value
+                                    .Value = _BeforeEditRow.Cells(ii).Value
                                 End If
                                 .ErrorText = ""
                             End With
@@ -349,16 +348,16 @@ Public Class DataGridViewEx
 
             ' The snapshot is taken only while the row is not dirty, so re-entering a row under
             ' edit keeps its pre-edit values.
-            _DataRow = New DataGridViewRow
+            _BeforeEditRow = New DataGridViewRow
             With Rows(e.RowIndex).Cells
                 For ii As Short = 0 To .Count - 1
-                    _DataRow.Cells.Add(DirectCast(.Item(ii).Clone, DataGridViewCell))
-                    _DataRow.Cells(ii).Value = .Item(ii).Value
+                    _BeforeEditRow.Cells.Add(DirectCast(.Item(ii).Clone, DataGridViewCell))
+                    _BeforeEditRow.Cells(ii).Value = .Item(ii).Value
                 Next
             End With
 
             ' Records whether the row was the new-row placeholder; read by Escape.
-            _DataRow.Tag = Rows(e.RowIndex).IsNewRow
+            _BeforeEditRow.Tag = Rows(e.RowIndex).IsNewRow
 
         End If
 
