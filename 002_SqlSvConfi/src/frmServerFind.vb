@@ -79,26 +79,26 @@ Public Class frmServerFind
             Me.trvDataSource.Nodes.Add("root", "データベース エンジン", "root", "root")
 
             For rowCnt As Short = 0 To CShort(_ServerList.Rows.Count - 1)
-                Dim sectionName As String = ""
-                Dim sectionKey As String = ""
+                Dim dataSourceName As String = ""
+                Dim nodeText As String = ""
 
                 'インスタンス名称がない(デフォルトインスタンス)の場合はサーバー名、他はサーバー名\インスタンス名
                 If _ServerList.Rows(rowCnt).Item("InstanceName").ToString.Trim = "" Then
-                    sectionName = _ServerList.Rows(rowCnt).Item("ServerName").ToString
+                    dataSourceName = _ServerList.Rows(rowCnt).Item("ServerName").ToString
                 Else
-                    sectionName = _ServerList.Rows(rowCnt).Item("ServerName").ToString & "\" & _ServerList.Rows(rowCnt).Item("InstanceName").ToString
+                    dataSourceName = _ServerList.Rows(rowCnt).Item("ServerName").ToString & "\" & _ServerList.Rows(rowCnt).Item("InstanceName").ToString
                 End If
 
                 'バージョン情報が取得できていれば、表示用の接続キーをバージョン付きでセット
                 If Val(_ServerList.Rows(rowCnt).Item("Version").ToString) = 0 Then
-                    sectionKey = sectionName
+                    nodeText = dataSourceName
                 Else
                     ' Example: Version "9.00.1399.06" gives Val 9, formatted "9.00" and shown as
                     ' "(9.0)"; "10.50.1600.1" gives "(10.50)".
-                    sectionKey = sectionName + "       (" + Val(_ServerList.Rows(rowCnt).Item("Version").ToString).ToString("0.00").Replace(".00", ".0") + ")"
+                    nodeText = dataSourceName + "       (" + Val(_ServerList.Rows(rowCnt).Item("Version").ToString).ToString("0.00").Replace(".00", ".0") + ")"
                 End If
                 'サーバー名をツリーノードに追加
-                Me.trvDataSource.Nodes("root").Nodes.Add(sectionName, sectionKey, "Database", "Database")
+                Me.trvDataSource.Nodes("root").Nodes.Add(dataSourceName, nodeText, "Database", "Database")
 
             Next rowCnt
         End If
