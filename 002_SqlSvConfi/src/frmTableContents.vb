@@ -572,14 +572,14 @@ Public Class frmTableContents
                 _SqlCn.ChangeCatalog(_CatalogName)
                 _ColumnData = _SqlCn.OpenDataSource(SysClass.GetColumnDataSQL(_SqlCn, _TableName), _TableName)
                 With _ColumnData.Tables(_TableName)
-                    Dim Loop1 As Int32
+                    Dim RowIndex As Int32
 
                     'DataType情報を列データに追加する
-                    For Loop1 = 0 To .Rows.Count - 1
+                    For RowIndex = 0 To .Rows.Count - 1
                         ' Fills DataType from the raw type columns. CInt and CShort throw if
                         ' Length, Int, Dec or Digit come back empty or DBNull, and the general
                         ' Catch below handles that.
-                        .Rows(Loop1).Item("DataType") = SysClass.GetDataType(.Rows(Loop1).Item("TypeName").ToString, CInt(.Rows(Loop1).Item("Length").ToString), CShort(.Rows(Loop1).Item("Int").ToString), CShort(.Rows(Loop1).Item("Dec").ToString), CShort(.Rows(Loop1).Item("Digit").ToString), .Rows(Loop1).Item("UserTypeName").ToString)
+                        .Rows(RowIndex).Item("DataType") = SysClass.GetDataType(.Rows(RowIndex).Item("TypeName").ToString, CInt(.Rows(RowIndex).Item("Length").ToString), CShort(.Rows(RowIndex).Item("Int").ToString), CShort(.Rows(RowIndex).Item("Dec").ToString), CShort(.Rows(RowIndex).Item("Digit").ToString), .Rows(RowIndex).Item("UserTypeName").ToString)
                     Next
                 End With
 
@@ -628,11 +628,11 @@ Public Class frmTableContents
         End If
 
         '並び替え不要
-        Dim Loop2 As Int32
-        For Loop2 = 0 To dgvContensData.Columns.Count - 1
+        Dim ColumnIndex As Int32
+        For ColumnIndex = 0 To dgvContensData.Columns.Count - 1
             ' Sorting is turned off so displayed row positions stay in fill order, which the
             ' navigation buttons and row count rely on.
-            dgvContensData.Columns(Loop2).SortMode = DataGridViewColumnSortMode.NotSortable
+            dgvContensData.Columns(ColumnIndex).SortMode = DataGridViewColumnSortMode.NotSortable
         Next
 
         '総数 = 行数
