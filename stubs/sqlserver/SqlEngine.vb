@@ -31,8 +31,8 @@ Public Class SqlEngine
 
     ''' <summary>The database's name as stored, compared case-insensitively; Nothing if none.</summary>
     Public Function FindDatabase(ByVal name As String) As String
-        For Each name2 As String In DatabaseNames()
-            If String.Equals(name2, name, StringComparison.OrdinalIgnoreCase) Then Return name2
+        For Each storedName As String In DatabaseNames()
+            If String.Equals(storedName, name, StringComparison.OrdinalIgnoreCase) Then Return storedName
         Next
         Return Nothing
     End Function
@@ -436,7 +436,7 @@ Public Class DbSession
             Select Case type
                 Case "char", "varchar", "nchar", "nvarchar"
                     length = If(args.Length = 0, 1, If(args(0).ToUpperInvariant() = "MAX", -1, CInt(args(0))))
-                Case "text" : length = 2147483647
+                Case "text" : length = Integer.MaxValue
                 Case "ntext" : length = 1073741823
                 Case "int" : precision = 10 : scale = 0
                 Case "bigint" : precision = 19 : scale = 0
